@@ -124,6 +124,7 @@ Public Class Form_Main
     Public Function getValue(tag As String, source As String) As String
         Dim result As String = source
         Try
+            If Not source.Contains(tag) Then Return ""
             Dim start = result.IndexOf(tag) + tag.Length + 1
             result = source.Substring(start)
             Dim [end] = result.IndexOf("</")
