@@ -42,10 +42,12 @@ Public Class Form_Main
     ''' Start downloading and installing the latest version.
     ''' </summary>
     Private Sub downloadUpdateThread(beta As Boolean)
+        Dim path As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\Remote Control Server\Remote Control Server.exe"
+        Dim current As Byte() = Nothing
         Try
-            Dim path As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\Remote Control Server\Remote Control Server.exe"
             If My.Computer.FileSystem.FileExists(path) Then
                 Try
+                    current = My.Computer.FileSystem.ReadAllBytes(path)
                     My.Computer.FileSystem.DeleteFile(path)
                 Catch ex As Exception
                     showDialog("Error", "Removing the current server failed. You may not have the sufficient rights, please start this tool as Administrator. Also make sure that the server is not currently running.")
@@ -60,6 +62,7 @@ Public Class Form_Main
             Process.Start(path)
             closeUpdater()
         Catch ex As Exception
+            If current IsNot Nothing Then My.Computer.FileSystem.WriteAllBytes(path, current, False)
             showDialog("Error", "Downloading the latest server failed. You may not have the sufficient rights, please start this tool as Administrator." + vbCrLf + ex.ToString())
         End Try
     End Sub

@@ -136,7 +136,7 @@ Public Class UpdaterTests
     End Sub
 
     <Fact>
-    Public Sub WithoutUpdateServerValuesAreEmptyAndDownloadShowsTheErrorDialog()
+    Public Sub WithoutUpdateServerValuesAreEmptyAndDownloadShowsTheErrorDialogAndKeepsTheServer()
         WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:" & UpdateServerFixture.FreePort())
         StartUpdater()
         Assert.Equal("", form.getWebRequest(Form_Main.url_update))
@@ -147,6 +147,7 @@ Public Class UpdaterTests
         Assert.Equal("Error", dialog.Text)
         dialog.Invoke(New Action(AddressOf dialog.Close))
         WaitFor(Function() Not form.dialogActive)
+        Assert.Equal("old server", File.ReadAllText(installed))
         Assert.True(updater.IsAlive)
     End Sub
 End Class
