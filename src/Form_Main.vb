@@ -32,6 +32,7 @@ Public Class Form_Main
     ''' Start downloading and installing the latest version
     ''' </summary>
     Public Sub downloadUpdate(beta As Boolean)
+        If Not btn_download.Enabled Then Exit Sub
         btn_download.Enabled = False
         log("Downloading...")
         Dim thread As New Threading.Thread(Sub() downloadUpdateThread(beta))
@@ -75,6 +76,7 @@ Public Class Form_Main
             Else
                 dialogActive = True
                 MessageBox.Show(message, title, MessageBoxButtons.OK, MessageBoxIcon.None)
+                btn_download.Enabled = True
                 dialogActive = False
             End If
         Catch ex As Exception
