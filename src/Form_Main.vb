@@ -148,13 +148,15 @@ Public Class Form_Main
     ''' </summary>
     ''' <param name="url">the url to load</param>
     Public Function getWebRequest(url As String)
-        Dim client As New WebClient
-        client.Encoding = Encoding.UTF8
-        Try
-            Return client.DownloadString(url)
-        Catch ex As Exception
-            Return ""
-        End Try
+        Using client As New WebClient
+            client.Encoding = Encoding.UTF8
+            Try
+                Return client.DownloadString(url)
+            Catch ex As Exception
+                log("Checking for updates failed: " + ex.Message)
+                Return ""
+            End Try
+        End Using
     End Function
 
     Public Delegate Sub logCallback(ByVal message As String)
